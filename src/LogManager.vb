@@ -2,9 +2,9 @@ Imports System.Net.Http
 Imports System.Web.Script.Serialization
 
 Public Class LogManager
-    ' Replace these with your actual script URLs
-    Private Const URL_ERROR_LOG As String = "https://script.google.com/macros/s/<ERROR_LOG_DEPLOYMENT_ID>/exec"
-    Private Const URL_DUPLICATE_DATA As String = "https://script.google.com/macros/s/<DUPLICATE_DATA_DEPLOYMENT_ID>/exec"
+    ' The script URLs come from the settings ErrorLogUrl and DuplicateDataUrl.
+    Private Shared ReadOnly URL_ERROR_LOG As String = My.Settings.ErrorLogUrl
+    Private Shared ReadOnly URL_DUPLICATE_DATA As String = My.Settings.DuplicateDataUrl
 
     ' --- Duplicate Data ---
     Public Shared Async Sub SendDuplicateDataAsync(rows As List(Of Dictionary(Of String, String)))

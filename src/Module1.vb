@@ -9,7 +9,7 @@ Module Module1
     ''' </summary>
     Public CONN As New SqlConnection(My.Settings.HC_STORAGEConnectionString)
     Public CONNBBY As New SqlConnection(My.Settings.HC_BBYConnectionString)
-    Public dBaseConnection As New System.Data.OleDb.OleDbConnection
+    Public dBaseConnection As New System.Data.OleDb.OleDbConnection(My.Settings.dBaseConnectionString)
     Public Ship_ID As Integer
     Public Receive_ID As Integer
     Public Username As String = ""

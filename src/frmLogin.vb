@@ -81,7 +81,7 @@ Public Class frmLogin
         Next
 
         If Mid(iStr, 1, 2) = "19" Then
-            My.Settings.RunTimeConnectionString = " Data Source=10.8.0.10;Initial Catalog=HC_STORAGE;Persist Security Info=True;User ID=<user>;Password=<password>"
+            My.Settings.RunTimeConnectionString = My.Settings.HC_GatewayConnectionString
             CONN = New SqlConnection(My.Settings.HC_STORAGEConnectionString)
         End If
         Me.Text = "System Login v." & String.Format("{0}.{1:00}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor)

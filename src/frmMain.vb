@@ -145,7 +145,7 @@ Public Class frmMain
             ' value.
             Dim encodedMessage As String = Uri.EscapeDataString(message)
 
-            strURL = $"https://api.telegram.org/bot{botToken}/sendMessage?chat_id={chatId}&text={encodedMessage}"
+            strURL = $"{My.Settings.TelegramApiUrl}/bot{botToken}/sendMessage?chat_id={chatId}&text={encodedMessage}"
 
             Dim request As WebRequest = WebRequest.Create(strURL)
             request.Method = "GET"

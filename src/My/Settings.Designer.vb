@@ -62,6 +62,53 @@ Namespace My
             End Get
         End Property
         
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=C:\dBase;Extended Properties=dBASE IV"),  _
+         Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.ConnectionString)>  _
+        Public ReadOnly Property dBaseConnectionString() As String
+            Get
+                Return CType(Me("dBaseConnectionString"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute(" Data Source=10.8.0.10;Initial Catalog=HC_STORAGE;Persist Security Info=True;User ID=<user>;Password=<password>"),  _
+         Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.ConnectionString)>  _
+        Public ReadOnly Property HC_GatewayConnectionString() As String
+            Get
+                Return CType(Me("HC_GatewayConnectionString"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://script.google.com/macros/s/<ERROR_LOG_DEPLOYMENT_ID>/exec")>  _
+        Public ReadOnly Property ErrorLogUrl() As String
+            Get
+                Return CType(Me("ErrorLogUrl"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://script.google.com/macros/s/<DUPLICATE_DATA_DEPLOYMENT_ID>/exec")>  _
+        Public ReadOnly Property DuplicateDataUrl() As String
+            Get
+                Return CType(Me("DuplicateDataUrl"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://api.telegram.org")>  _
+        Public ReadOnly Property TelegramApiUrl() As String
+            Get
+                Return CType(Me("TelegramApiUrl"),String)
+            End Get
+        End Property
+        
         Public WriteOnly Property RunTimeConnectionString() As String
             Set(value As String)
                 My.Settings("HC_STORAGEConnectionString") = value
