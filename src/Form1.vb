@@ -420,7 +420,7 @@ Public Class Form1
 
             ListBox1.Items.Add(Now() & " Location UPDATED")
             If Not BackgroundWorker1.IsBusy Then
-
+                BackgroundWorker1.RunWorkerAsync()
             Else
                 ListBox1.Items.Add(Now() & " Background1 BUSY!!")
             End If
@@ -499,7 +499,7 @@ Public Class Form1
 
 
         If Not BackgroundWorker1.IsBusy Then
-
+            BackgroundWorker1.RunWorkerAsync()
         End If
     End Sub
 
@@ -539,6 +539,7 @@ Public Class Form1
         'CONTAINER IN BACKGROUND JOB : CREATION CONTAINER LOCATION & PALLETS AFTER TSXX IMPORT
         Try
             DBopen()
+            dBaseConnection.Open()
 
             ' Adds a container row for each inbound PRONUMBER with ISContainer = 1 that has no row
             ' yet. PRONUMBERs already present are skipped.
@@ -743,6 +744,7 @@ Public Class Form1
 
                 If cmd.ExecuteScalar Then
                     If Not BackgroundWorker1.IsBusy Then
+                        BackgroundWorker1.RunWorkerAsync()
                     End If
 
                     'UPDATE FLAG ('1') to( 0)

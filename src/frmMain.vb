@@ -849,7 +849,7 @@ SkipToNextRecord:
     ''' The whole sync runs synchronously on the UI thread after the form is shown. The DoEvents
     ''' calls let the log list repaint between steps.
     ''' </summary>
-    Private Sub frmMain_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
+    Private Sub frmMain_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown, Button1.Click
         Try
             ListBox1.Items.Add(Now() & " - FORM LOADED")
 

@@ -66,20 +66,17 @@ Namespace Global.System.Data.OleDb
             Me.Connection = connection
         End Sub
 
-        ' Runs with the connection as the caller left it; a closed one is opened for this call only.
+        ' Like OLE DB, a command needs an open connection.
         Private Function Run(Of T)(work As Func(Of SqliteCommand, T)) As T
-            Dim wasClosed As Boolean = Connection.State <> ConnectionState.Open
-            If wasClosed Then Connection.Open()
-            Try
-                Using command As New SqliteCommand(Sql, Connection.Sqlite)
-                    For Each value As Object In Parameters.Values
-                        command.Parameters.Add(New SqliteParameter With {.Value = value})
-                    Next
-                    Return work(command)
-                End Using
-            Finally
-                If wasClosed Then Connection.Close()
-            End Try
+            If Connection.State <> ConnectionState.Open Then
+                Throw New InvalidOperationException("The command requires an open and available Connection.")
+            End If
+            Using command As New SqliteCommand(Sql, Connection.Sqlite)
+                For Each value As Object In Parameters.Values
+                    command.Parameters.Add(New SqliteParameter With {.Value = value})
+                Next
+                Return work(command)
+            End Using
         End Function
 
         Public Function ExecuteScalar() As Object
@@ -218,17 +215,26 @@ Namespace Global.System.Data.OleDb
 
     Public Class OleDbDataAdapter
         Private ReadOnly Command As OleDbCommand
+        Private ReadOnly Connection As OleDbConnection
 
         Public Sub New(sql As String, connection As OleDbConnection)
             Command = New OleDbCommand(sql, connection)
+            Me.Connection = connection
         End Sub
 
+        ' Like a data adapter, Fill opens a closed connection for the call and closes it again.
         Public Function Fill(dataSet As DataSet) As Integer
-            Dim reader As IDataReader = Command.ExecuteReader()
-            Dim table As DataTable = If(dataSet.Tables.Count > 0, dataSet.Tables(0), dataSet.Tables.Add())
-            Dim before As Integer = table.Rows.Count
-            table.Load(reader)
-            Return table.Rows.Count - before
+            Dim wasClosed As Boolean = Connection.State <> ConnectionState.Open
+            If wasClosed Then Connection.Open()
+            Try
+                Dim reader As IDataReader = Command.ExecuteReader()
+                Dim table As DataTable = If(dataSet.Tables.Count > 0, dataSet.Tables(0), dataSet.Tables.Add())
+                Dim before As Integer = table.Rows.Count
+                table.Load(reader)
+                Return table.Rows.Count - before
+            Finally
+                If wasClosed Then Connection.Close()
+            End Try
         End Function
     End Class
 End Namespace
