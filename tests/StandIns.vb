@@ -14,6 +14,8 @@ Public Module StandIns
     ' Starts the stand-ins once; the program's modules are reached only after the settings are in.
     Public Sub Reset()
         If Not Started Then
+            ' Forms made by a test install no context of their own on xunit's pool threads.
+            WindowsFormsSynchronizationContext.AutoInstall = False
             LoadSettings()
             IO.File.Delete("tortevan-test.db")
             Call New SqlServerStub.TdsServer(14330, "tortevan-test.db").Start()
@@ -92,14 +94,24 @@ Public Module StandIns
         Return table.Rows
     End Function
 
-    ' Calls a form's private step, as its events do.
+    ' The message boxes the last Run showed.
+    Public Shown As New List(Of String)
+
+    ' Calls a form's private step, as its events do, closing any message box it shows.
     Public Function Run(target As Object, name As String, ParamArray args() As Object) As Object
         Dim method = target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-        Try
-            Return method.Invoke(target, args)
-        Catch ex As TargetInvocationException
-            Throw ex.InnerException
-        End Try
+        Dim result As Object = Nothing
+        ' Without a synchronization context the program's async posts finish on the thread pool,
+        ' so xunit does not wait on them after the test.
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+        Shown = Dialogs(Sub()
+                            Try
+                                result = method.Invoke(target, args)
+                            Catch ex As TargetInvocationException
+                                Throw ex.InnerException
+                            End Try
+                        End Sub)
+        Return result
     End Function
 
     Public Sub SetField(target As Object, name As String, value As Object)
