@@ -743,14 +743,14 @@ Public Class Form1
                 cmd = New SqlClient.SqlCommand("SELECT Flag FROM TSSync WHERE ID = '1'", CONN)
 
                 If cmd.ExecuteScalar Then
-                    If Not BackgroundWorker1.IsBusy Then
-                        BackgroundWorker1.RunWorkerAsync()
-                    End If
-
                     'UPDATE FLAG ('1') to( 0)
                     cmd = New SqlClient.SqlCommand("UPDATE TSSync SET LTime = GETDATE(), Flag = 0 WHERE ID = '1'", CONN)
                     cmd.ExecuteNonQuery()
 
+                    ' Started last: the worker shares CONN with this thread.
+                    If Not BackgroundWorker1.IsBusy Then
+                        BackgroundWorker1.RunWorkerAsync()
+                    End If
                 End If
                 Timer1.Enabled = True ' Enable Timer1 Over Midnight
                 Timer1.Start()
