@@ -136,6 +136,7 @@ Partial Class frmLogin
         '
         'BGW1
         '
+        Me.BGW1.WorkerSupportsCancellation = True
         '
         'Panel1
         '

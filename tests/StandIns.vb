@@ -115,7 +115,7 @@ Public Module StandIns
     End Function
 
     Public Sub SetField(target As Object, name As String, value As Object)
-        target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(target, value)
+        target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(target, value)
     End Sub
 
     ' Pumps the message loop until the condition holds or the seconds run out.
