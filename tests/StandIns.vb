@@ -43,11 +43,6 @@ Public Module StandIns
     ' Mono's settings provider reads the test host's own config, so the program's settings are
     ' taken from its App.config here, before any module reads them.
     Private Sub LoadSettings()
-        For Each setting As ConnectionStringSettings In ConfigurationManager.ConnectionStrings
-            If setting.Name.StartsWith("BrinoRix.My.MySettings.") Then
-                BrinoRix.My.Settings(setting.Name.Substring(23)) = setting.ConnectionString
-            End If
-        Next
         Dim section = CType(ConfigurationManager.GetSection("applicationSettings/BrinoRix.My.MySettings"), ClientSettingsSection)
         For Each setting As SettingElement In section.Settings
             BrinoRix.My.Settings(setting.Name) = setting.Value.ValueXml.InnerText
