@@ -846,7 +846,8 @@ SkipToNextRecord:
     End Function
 
     ''' <summary>
-    ''' The whole sync runs synchronously on the UI thread after the form is shown. The DoEvents
+    ''' The whole sync runs synchronously on the UI thread after the form is shown, and again on
+    ''' each SYNC START click. The DoEvents
     ''' calls let the log list repaint between steps.
     ''' </summary>
     Private Sub frmMain_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown, Button1.Click
