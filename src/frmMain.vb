@@ -847,8 +847,7 @@ SkipToNextRecord:
 
     ''' <summary>
     ''' The whole sync runs synchronously on the UI thread after the form is shown, and again on
-    ''' each SYNC START click. The DoEvents
-    ''' calls let the log list repaint between steps.
+    ''' each SYNC START click. The DoEvents calls let the log list repaint between steps.
     ''' </summary>
     Private Sub frmMain_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown, Button1.Click
         Try
