@@ -76,15 +76,20 @@ Public Class Form1Tests
         Sql("INSERT INTO Location (Barcode, Old_Location, Input_Check) VALUES ('C2', 'D20003', 1)")
         DBase("INSERT INTO inventry (LOT_NUM, LOT_EXT, CONTPERPLT, QTY_AVAIL, AISLE, BAY) VALUES ('L2', '1', 10, 5, 'D30', '001'), ('L2', '4', 10, 3, 'D2', '000')")
         DBase("INSERT INTO inbndlst (lot_num, lot_ext) VALUES ('L2', '4')")
+        ' Moved to a centre: no aisle or bay, and the building stays as it was.
+        Sql("INSERT INTO Inventory (Barcode, Lot_No, Lot_Ext, Qty, Location) VALUES ('C3', 'L3', 0, 10, 'FRASERWOOD CENTRE')")
+        Sql("INSERT INTO Location (Barcode, Old_Location, Input_Check) VALUES ('C3', 'D40001', 1)")
+        DBase("INSERT INTO inventry (LOT_NUM, LOT_EXT, CONTPERPLT, QTY_AVAIL, BUILDING, AISLE, BAY) VALUES ('L3', '', 10, 5, 'DRY', 'D40', '001')")
+        DBase("INSERT INTO inbndlst (lot_num, lot_ext, building) VALUES ('L3', '', 'DRY')")
         Click(Form.Button2)
         Assert.Equal("REMAINING : 44", Form.lblTimer.Text)
         SetField(Form, "TimerCounter", 44)
         Click(Form.Button2)
         Assert.True(Completed())
         Assert.EndsWith(" Location UPDATED", Log().First())
-        Assert.Equal({"L1||ROY CENTRE|DRY|D12|045", "L2|4|ROY CENTRE|FZ|F10|020"},
+        Assert.Equal({"L1||ROY CENTRE|DRY|D12|045", "L2|4|ROY CENTRE|FZ|F10|020", "L3||FRASERWOOD CENTRE|DRY||"},
                      DBase("SELECT lot_num, lot_ext, location, building, Aisle, Bay FROM inbndlst ORDER BY lot_num").Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
-        Assert.Equal({"L1||D12|045", "L2|1|D30|001", "L2|4|F10|020"},
+        Assert.Equal({"L1||D12|045", "L2|1|D30|001", "L2|4|F10|020", "L3|||"},
                      DBase("SELECT LOT_NUM, LOT_EXT, AISLE, BAY FROM inventry ORDER BY LOT_NUM, LOT_EXT").Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
         Assert.Equal(0L, Sql("SELECT COUNT(*) FROM Location WHERE Input_Check = 1 OR Job_Number <> @p0", Now.ToString("yyyyMMdd")))
         Assert.Equal("4", Sql("SELECT Diff_Ext FROM Inventory WHERE Barcode = 'C2'"))
