@@ -246,12 +246,10 @@ Public Class TdsServer
     End Sub
 End Class
 
-' The SQL Server types the stand-in reads and writes: a TDS type byte, its length and, for
-' decimals, the scale.
+'' A TDS type byte and its length.
 Public Class TdsType
     Public Code As Byte
     Public Length As Integer
-    Public Scale As Byte
 End Class
 
 Public Class TdsReader
@@ -294,68 +292,49 @@ Public Class TdsReader
         Return Encoding.Unicode.GetString(Take(count * 2))
     End Function
 
+    ' The types the program's parameters and bulk loads use: int, bit, float, datetime,
+    ' smalldatetime (all nullable) and nvarchar.
     Public Function TypeInfo() As TdsType
         Dim type As New TdsType With {.Code = [Byte]()}
-        Select Case type.Code
-            Case &H26, &H68, &H6D, &H6F, &H6E, &H24
-                type.Length = [Byte]()
-            Case &H6A, &H6C
-                type.Length = [Byte]()
-                [Byte]()
-                type.Scale = [Byte]()
-            Case &HE7, &HA7, &HEF, &HAF
-                type.Length = UInt16()
-                Take(5)
-            Case &HA5, &HAD
-                type.Length = UInt16()
-            Case &H38 : type.Length = -4
-            Case &H32, &H30 : type.Length = -1
-            Case &H34 : type.Length = -2
-            Case &H7F, &H3E, &H3D : type.Length = -8
-            Case &H3A : type.Length = -4
-        End Select
+        If type.Code = &HE7 Then
+            type.Length = UInt16()
+            Take(5)
+        Else
+            type.Length = [Byte]()
+        End If
         Return type
     End Function
 
     ' Reads one value of the type; NULL comes back as DBNull.
     Public Function Value(type As TdsType) As Object
-        Select Case type.Code
-            Case &HE7, &HA7, &HEF, &HAF, &HA5, &HAD
-                Dim bytes() As Byte
-                If type.Length = &HFFFF Then
-                    Dim total = BitConverter.ToUInt64(Take(8), 0)
-                    If total = UInt64.MaxValue Then Return DBNull.Value
-                    Dim parts As New MemoryStream
-                    Do
-                        Dim chunk = Int32()
-                        If chunk = 0 Then Exit Do
-                        parts.Write(Take(chunk), 0, chunk)
-                    Loop
-                    bytes = parts.ToArray()
-                Else
-                    Dim size = UInt16()
-                    If size = &HFFFF Then Return DBNull.Value
-                    bytes = Take(size)
-                End If
-                If type.Code = &HA5 OrElse type.Code = &HAD Then Return bytes
-                Return If(type.Code = &HE7 OrElse type.Code = &HEF, Encoding.Unicode.GetString(bytes), Encoding.GetEncoding(1252).GetString(bytes))
-        End Select
-        Dim length = If(type.Length < 0, -type.Length, CInt([Byte]()))
+        If type.Code = &HE7 Then
+            Dim bytes() As Byte
+            If type.Length = &HFFFF Then
+                Dim total = BitConverter.ToUInt64(Take(8), 0)
+                If total = UInt64.MaxValue Then Return DBNull.Value
+                Dim parts As New MemoryStream
+                Do
+                    Dim chunk = Int32()
+                    If chunk = 0 Then Exit Do
+                    parts.Write(Take(chunk), 0, chunk)
+                Loop
+                bytes = parts.ToArray()
+            Else
+                Dim size = UInt16()
+                If size = &HFFFF Then Return DBNull.Value
+                bytes = Take(size)
+            End If
+            Return Encoding.Unicode.GetString(bytes)
+        End If
+        Dim length = CInt([Byte]())
         If length = 0 Then Return DBNull.Value
         Dim v = Take(length)
         Select Case type.Code
-            Case &H68, &H32 : Return v(0) <> 0
-            Case &H6D, &H3E : Return If(length = 4, CDbl(BitConverter.ToSingle(v, 0)), BitConverter.ToDouble(v, 0))
-            Case &H6F, &H3D, &H3A
+            Case &H68 : Return v(0) <> 0
+            Case &H6D : Return If(length = 4, CDbl(BitConverter.ToSingle(v, 0)), BitConverter.ToDouble(v, 0))
+            Case &H6F
                 If length = 4 Then Return New Date(1900, 1, 1).AddDays(BitConverter.ToUInt16(v, 0)).AddMinutes(BitConverter.ToUInt16(v, 2))
                 Return New Date(1900, 1, 1).AddDays(BitConverter.ToInt32(v, 0)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(v, 4) * 10 / 3.0))
-            Case &H6A, &H6C
-                Dim magnitude As Decimal = 0
-                For i = length - 1 To 1 Step -1
-                    magnitude = magnitude * 256 + v(i)
-                Next
-                magnitude /= CDec(Math.Pow(10, type.Scale))
-                Return If(v(0) = 1, magnitude, -magnitude)
             Case Else
                 Select Case length
                     Case 1 : Return CInt(v(0))
