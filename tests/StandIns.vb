@@ -18,6 +18,8 @@ Public Module StandIns
             WindowsFormsSynchronizationContext.AutoInstall = False
             LoadSettings()
             IO.File.Delete("tortevan-test.db")
+            ' A file left by an earlier run may lack tables; the dBase stand-in makes a new one when Module1 starts.
+            IO.File.Delete(DBaseFile)
             Call New SqlServerStub.TdsServer(14330, "tortevan-test.db").Start()
             Dim hooks As New Threading.Thread(Sub() WebHooksStub.Program.Main({"18080", HookLog})) With {.IsBackground = True}
             hooks.Start()
@@ -76,9 +78,8 @@ Public Module StandIns
 
     ' Runs SQL on the dBase stand-in's file with the values as ?; returns the rows.
     Public Function DBase(text As String, ParamArray values() As Object) As DataRowCollection
-        Dim file = New Common.DbConnectionStringBuilder With {.ConnectionString = BrinoRix.My.Settings.dBaseConnectionString}
         Dim table As New DataTable
-        Using connection As New SqliteConnection("Data Source=" & file("Data Source").ToString() & ";Version=3"),
+        Using connection As New SqliteConnection("Data Source=" & DBaseFile & ";Version=3"),
               command As New SqliteCommand(text, connection)
             For Each value In values
                 command.Parameters.Add(New SqliteParameter With {.Value = value})
@@ -88,6 +89,12 @@ Public Module StandIns
         End Using
         Return table.Rows
     End Function
+
+    Private ReadOnly Property DBaseFile As String
+        Get
+            Return New Common.DbConnectionStringBuilder With {.ConnectionString = BrinoRix.My.Settings.dBaseConnectionString}("Data Source").ToString()
+        End Get
+    End Property
 
     ' The message boxes the last Run showed.
     Public Shown As New List(Of String)
