@@ -24,8 +24,8 @@ Public Class Form1
     Private Timer1Error As Integer = 0
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        ' The dataset is cleared first so the grid shows only the current inbound rows.
-        ds.Clear()
+        ' The dataset is reset first so the grid shows only the current inbound rows and columns.
+        ds.Reset()
         adapter = New OleDb.OleDbDataAdapter(
                   "SELECT Pronumber, Owner, PONUMBER, RECV_Date, Pallets,Comments FROM inbound",
             dBaseConnection)
@@ -122,7 +122,7 @@ Public Class Form1
             DBopen() 'SQL connection (ZENMEZO)
 
             ' INBNDLST LOCATION CORRECTION 
-            ds.Clear()
+            ds.Reset()
             Dim strSQL As String
             ' Grid column order used below: 0 Loc_ID, 1 Lot_No, 2 Lot_Ext, 4 Item_Name, 5 Qty, 7
             ' Location, 8 Aisle, 9 Bay, 10 Old_Location, 13 Input_Check, 14 Barcode, 15 Diff_Ext.

@@ -96,6 +96,23 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub SEARCH_and_the_45th_tick_each_fill_the_grid_with_their_own_columns()
+        DBase("INSERT INTO inbound VALUES (1001, 'ACME', 'PO1', '05/12/2026', 12, 'first')")
+        Sql("INSERT INTO Inventory (Barcode, Lot_No, Lot_Ext, Qty, Location, Aisle, Bay) VALUES ('C1', 'L1', 0, 10, 'ROY CENTRE', 'D12', '045')")
+        Sql("INSERT INTO Location (Barcode, Old_Location, Input_Check) VALUES ('C1', 'D11001', 1)")
+        DBase("INSERT INTO inventry (LOT_NUM, LOT_EXT, CONTPERPLT, QTY_AVAIL, AISLE, BAY) VALUES ('L1', '', 10, 5, 'D11', '001')")
+        Click(Form.Button1)
+        SetField(Form, "TimerCounter", 44)
+        Click(Form.Button2)
+        Assert.True(Completed())
+        Assert.Equal("D12|045", String.Join("|", DBase("SELECT AISLE, BAY FROM inventry")(0).ItemArray))
+        Assert.Equal(0L, Sql("SELECT COUNT(*) FROM Location WHERE Input_Check = 1"))
+        Click(Form.Button1)
+        Assert.Equal(6, Form.DataGrid1.ColumnCount)
+        Assert.Equal("1001|ACME|PO1|05/12/2026|12|first", String.Join("|", Form.DataGrid1.Rows(0).Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value)))
+    End Sub
+
+    <Fact>
     Public Sub Timer2_copies_dBase_inventory_once_a_day_and_runs_the_flagged_sync()
         For i = 1 To 50
             DBase("INSERT INTO inventry (OWNER, LOT_NUM, QTY_AVAIL) VALUES ('ACME   ', ?, 5)", "L" & i)
