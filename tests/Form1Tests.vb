@@ -4,9 +4,11 @@ Public Class Form1Tests
     Implements IDisposable
 
     Private ReadOnly Form As Form1
+    Private ReadOnly Began As Date
 
     Public Sub New()
         Reset()
+        Began = Now
         Form = New Form1
     End Sub
 
@@ -91,7 +93,7 @@ Public Class Form1Tests
                      DBase("SELECT lot_num, lot_ext, location, building, Aisle, Bay FROM inbndlst ORDER BY lot_num").Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
         Assert.Equal({"L1||D12|045", "L2|1|D30|001", "L2|4|F10|020", "L3|||"},
                      DBase("SELECT LOT_NUM, LOT_EXT, AISLE, BAY FROM inventry ORDER BY LOT_NUM, LOT_EXT").Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
-        Assert.Equal(0L, Sql("SELECT COUNT(*) FROM Location WHERE Input_Check = 1 OR Job_Number <> @p0", Now.ToString("yyyyMMdd")))
+        Assert.Equal(0L, Sql("SELECT COUNT(*) FROM Location WHERE Input_Check = 1 OR Job_Number NOT BETWEEN @p0 AND @p1", Began.ToString("yyyyMMdd"), Now.ToString("yyyyMMdd")))
         Assert.Equal("4", Sql("SELECT Diff_Ext FROM Inventory WHERE Barcode = 'C2'"))
     End Sub
 

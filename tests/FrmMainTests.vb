@@ -4,9 +4,11 @@ Public Class FrmMainTests
     Implements IDisposable
 
     Private ReadOnly Form As frmMain
+    Private ReadOnly Began As Date
 
     Public Sub New()
         Reset()
+        Began = Now
         Form = New frmMain
         Form.CheckBox1.Checked = False
     End Sub
@@ -76,8 +78,10 @@ Public Class FrmMainTests
             barcode, lot, ext, qty, location, aisle, bay, diffExt)
     End Sub
 
+    ' Closed during the test: Job_Number is the date of the run, which may pass midnight.
     Private Function Closed(barcode As String) As Boolean
-        Return Sql("SELECT MAX(Loc_ID) FROM Location WHERE Barcode = @p0 AND ZENMEZO_Check = 0 AND Job_Number = @p1", barcode, Now.ToString("yyyyMMdd")) IsNot DBNull.Value
+        Return Sql("SELECT MAX(Loc_ID) FROM Location WHERE Barcode = @p0 AND ZENMEZO_Check = 0 AND Job_Number BETWEEN @p1 AND @p2",
+                   barcode, Began.ToString("yyyyMMdd"), Now.ToString("yyyyMMdd")) IsNot DBNull.Value
     End Function
 
     Private Function Logged() As String()
@@ -145,7 +149,9 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub A_failing_step_goes_to_the_error_log_and_the_sync_time_stays()
-        Sql("UPDATE TSSync SET Ltime = @p0 WHERE ID = 1", #12/1/2026 8:00:00 AM#)
+        ' Within the hour, so no delay warning goes out whatever the time of day.
+        Dim lastSync = Today.AddHours(Now.Hour)
+        Sql("UPDATE TSSync SET Ltime = @p0 WHERE ID = 1", lastSync)
         Sql("ALTER TABLE Ship_Item RENAME TO Ship_Item_Away")
         Try
             Run(Form, "frmMain_Shown", Form, EventArgs.Empty)
@@ -153,7 +159,7 @@ Public Class FrmMainTests
             Sql("ALTER TABLE Ship_Item_Away RENAME TO Ship_Item")
         End Try
         Assert.StartsWith("POST /errorlog {""appName"":""BrinoRix"",""stackTrace"":""SYNC Location UPDATE"",", Hooks().Single())
-        Assert.Equal(#12/1/2026 8:00:00 AM#, Sql("SELECT Ltime FROM TSSync WHERE ID = 1"))
+        Assert.Equal(lastSync, Sql("SELECT Ltime FROM TSSync WHERE ID = 1"))
         Assert.DoesNotContain(Log(), Function(line) line.EndsWith("ALL PROCESS FINISHED"))
     End Sub
 End Class
