@@ -18,8 +18,10 @@ Public Module StandIns
             WindowsFormsSynchronizationContext.AutoInstall = False
             LoadSettings()
             IO.File.Delete("tortevan-test.db")
-            ' A file left by an earlier run may lack tables; the dBase stand-in makes a new one when Module1 starts.
+            ' A file left by an earlier run may lack tables. Mono may start Module1 as soon as a test that
+            ' names it is compiled, so its dBase connection is made anew: the stand-in gives a new file its tables.
             IO.File.Delete(DBaseFile)
+            BrinoRix.Module1.dBaseConnection = Activator.CreateInstance(BrinoRix.Module1.dBaseConnection.GetType(), BrinoRix.My.Settings.dBaseConnectionString)
             Call New SqlServerStub.TdsServer(14330, "tortevan-test.db").Start()
             Dim hooks As New Threading.Thread(Sub() WebHooksStub.Program.Main({"18080", HookLog})) With {.IsBackground = True}
             hooks.Start()
