@@ -328,14 +328,15 @@ Public Class frmMain
                 cmd.Parameters.AddWithValue("@Barcode", DataGrid1.Rows(i).Cells(14).Value)
 
                 ' A count above one means this barcode was scanned before. The newest earlier row
-                ' already processed (ZENMEZO_CHECK = 0) supplies the old location. Only the first
-                ' of the TOP 2 rows is read.
+                ' already processed (ZENMEZO_CHECK = 0) supplies the old location; without one the
+                ' row keeps its own. Only the first of the TOP 2 rows is read.
                 If cmd.ExecuteScalar > 1 Then
                     strSQL = "SELECT TOP 2 New_Location FROM LOCATION WHERE BARCODE = @Barcode AND "
                     strSQL += "Loc_ID <> @LocID  AND ZENMEZO_CHECK = 0 ORDER BY LOC_ID desc "
                     cmd = New SqlCommand(strSQL, CONN)
                     cmd.Parameters.AddWithValue("@Barcode", DataGrid1.Rows(i).Cells(14).Value)
                     cmd.Parameters.AddWithValue("@LocID", DataGrid1.Rows(i).Cells(0).Value)
+                    aOLch1 = DataGrid1.Rows(i).Cells(10).Value.ToString
                     Dim strReader As SqlDataReader = cmd.ExecuteReader
                     If strReader.Read Then
                         aOLch1 = strReader.Item("New_Location")

@@ -119,10 +119,14 @@ Public Class FrmMainTests
         Stock("S4", "L6", 1, "ROY CENTRE", "D30", "001")
         Stock("S4b", "L6", 3, "ROY CENTRE", "D31", "0002")
         Scan("S4", "D32045", "D310002")
+        ' Scanned twice, but neither scan is processed yet: the old location stays as scanned.
+        Scan("S5", "D50001", "")
+        Scan("S5", "D50002", "D40001", inputCheck:=1)
         Run(Form, "LOCATION_UPDATE")
         Dim places = Rows("SELECT Barcode, Aisle, Bay, Diff_Ext FROM Inventory ORDER BY Barcode").Cast(Of DataRow).Select(Function(r) String.Join("/", r.ItemArray))
         Assert.Equal({"S1/D13/050/", "S3/D20/001/", "S3b/D22/003/2", "S4/D30/001/3", "S4b/D32/045/"}, places)
         Assert.Equal("D11002", Sql("SELECT Old_Location FROM Location WHERE Loc_ID = 2"))
+        Assert.Equal("D40001", Sql("SELECT Old_Location FROM Location WHERE Barcode = 'S5' AND New_Location = 'D50002'"))
         Assert.True(Closed("S1") AndAlso Closed("S3") AndAlso Closed("S4"))
         Assert.Equal({"S1/SAME EXT #1/D13050", "S3/DIFF_Ext #2/D22003", "S4/DIFFERENT EXT #4/D32045"}, Logged())
     End Sub
