@@ -25,8 +25,8 @@ CREATE TABLE dbo.Inventory (
     [Current_Qty] int NOT NULL DEFAULT 0,
     [Reserve_Qty] int NOT NULL DEFAULT 0,
     [Location] nvarchar(50) NOT NULL DEFAULT '',
-    [Aisle] nvarchar(10) NOT NULL DEFAULT '',
-    [Bay] nvarchar(10) NOT NULL DEFAULT '',
+    [Aisle] nvarchar(10) NULL DEFAULT '',
+    [Bay] nvarchar(10) NULL DEFAULT '',
     [Diff_Ext] nvarchar(10) NOT NULL DEFAULT '');
 
 CREATE TABLE dbo.TSSync ([ID] int PRIMARY KEY, [Ltime] datetime NULL, [Flag] bit NOT NULL DEFAULT 0);

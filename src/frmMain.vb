@@ -489,9 +489,9 @@ Public Class frmMain
                 NLoc = DataGrid1.Rows(i).Cells(10).Value
 
                 ' This reads Inventory's current Aisle and Bay for this lot, extension and
-                ' quantity. "ZZ" is used when nothing matches, so OLoc cannot equal an
-                ' Old_Location unless that also starts with ZZ. A leading space counts as empty,
-                ' and all spaces are removed before comparing.
+                ' quantity. "ZZ" is used when nothing matches or Aisle is NULL, so OLoc cannot equal
+                ' an Old_Location unless that also starts with ZZ. A NULL Bay or a leading space
+                ' counts as empty, and all spaces are removed before comparing.
                 strSQL = "SELECT Aisle FROM Inventory "
                 strSQL = strSQL + " WHERE Lot_No = @LotNo AND Lot_ext = @LotExt AND Qty = @Qty AND (Current_Qty > 0 OR Reserve_Qty > 0)  "
 
@@ -499,7 +499,7 @@ Public Class frmMain
                 cmd.Parameters.AddWithValue("@LotNo", strLot)
                 cmd.Parameters.AddWithValue("@LotExt", strExt)
                 cmd.Parameters.AddWithValue("@Qty", qty)
-                If cmd.ExecuteScalar Is Nothing Then
+                If cmd.ExecuteScalar Is Nothing OrElse IsDBNull(cmd.ExecuteScalar) Then
                     OLoc1 = "ZZ"
                 Else
                     OLoc1 = cmd.ExecuteScalar
@@ -513,7 +513,7 @@ Public Class frmMain
                 cmd.Parameters.AddWithValue("@LotNo", strLot)
                 cmd.Parameters.AddWithValue("@LotExt", strExt)
                 cmd.Parameters.AddWithValue("@Qty", qty)
-                OLoc2 = cmd.ExecuteScalar
+                OLoc2 = Convert.ToString(cmd.ExecuteScalar)
                 If Mid(OLoc2, 1, 1) = " " Then OLoc2 = ""
 
                 OLoc = (OLoc1 & OLoc2).Replace(" ", Nothing)
@@ -588,7 +588,7 @@ SkipToNextRecord:
                 cmd.Parameters.AddWithValue("@LotNo", strLot)
                 cmd.Parameters.AddWithValue("@DiffExt", strExt)
                 cmd.Parameters.AddWithValue("@Qty", qty)
-                If cmd.ExecuteScalar Is Nothing Then
+                If cmd.ExecuteScalar Is Nothing OrElse IsDBNull(cmd.ExecuteScalar) Then
                     OLoc1 = "ZZ"
                 Else
                     OLoc1 = cmd.ExecuteScalar
@@ -601,7 +601,7 @@ SkipToNextRecord:
                 cmd.Parameters.AddWithValue("@LotNo", strLot)
                 cmd.Parameters.AddWithValue("@DiffExt", strExt)
                 cmd.Parameters.AddWithValue("@Qty", qty)
-                OLoc2 = cmd.ExecuteScalar
+                OLoc2 = Convert.ToString(cmd.ExecuteScalar)
                 If Mid(OLoc2, 1, 1) = " " Then OLoc2 = ""
                 OLoc = (OLoc1 & OLoc2).Replace(" ", Nothing)
                 If OLoc = NLoc Then

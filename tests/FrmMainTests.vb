@@ -96,11 +96,14 @@ Public Class FrmMainTests
         Scan("A1", "D12045", "")
         Stock("U1", "L7", 0, "FRASERWOOD CENTRE", "D41", "001")
         Scan("U1", "D40001", "D99999")
+        ' Stock that has no aisle or bay yet is not where the scan says it was.
+        Sql("INSERT INTO Inventory (Barcode, Lot_No, Qty, Current_Qty, Location, Aisle, Bay) VALUES ('U2', 'L8', 10, 10, 'FRASERWOOD CENTRE', NULL, NULL)")
+        Scan("U2", "D42001", "D41001")
         Run(Form, "LOCATION_UPDATE")
         Assert.Equal("ROY CENTRE//", String.Join("/", Rows("SELECT Location, Aisle, Bay FROM Inventory WHERE Barcode = 'R1'")(0).ItemArray))
         Assert.True(Closed("R1"))
         Assert.True(Closed("A1"))
-        Assert.False(Closed("U1"))
+        Assert.False(Closed("U1") OrElse Closed("U2"))
         Assert.Equal({"R1/Centre Move/ROY CENTRE", "A1/ALL OUT #5/D12045"}, Logged())
         Assert.EndsWith(" - LOCATION UPDATE FINISHED", Log().Last())
     End Sub
