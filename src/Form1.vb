@@ -777,59 +777,66 @@ Public Class Form1
     Private Sub SyncInventory()
 
         dBaseConnection.Open()
-        DBopen()
+        Try
+            DBopen()
 
-        ' TSInventory is empty from here until the bulk copy ends. If the copy fails partway
-        ' through, the table holds only part of the rows. The exception also stops Timer2_Tick
-        ' before it writes the day's flag, so the sync is tried again on the next tick.
-        cmd = New SqlCommand("TRUNCATE TABLE TSInventory", CONN)
-        cmd.ExecuteNonQuery()
+            ' TSInventory is empty from here until the bulk copy ends. If the copy fails partway
+            ' through, the table holds only part of the rows. The exception also stops Timer2_Tick
+            ' before it writes the day's flag, so the sync is tried again on the next tick.
+            cmd = New SqlCommand("TRUNCATE TABLE TSInventory", CONN)
+            cmd.ExecuteNonQuery()
 
-        Olecmd = New OleDb.OleDbCommand("SELECT COUNT(*) FROM inventry", dBaseConnection)
-        Dim iResult As Integer = Olecmd.ExecuteScalar()
+            Olecmd = New OleDb.OleDbCommand("SELECT COUNT(*) FROM inventry", dBaseConnection)
+            Dim iResult As Integer = Olecmd.ExecuteScalar()
 
-        strSQL = "SELECT OWNER, ITEM_NUM, LOT_NUM, LOT_EXT, VENDORCODE, VENDORITEM, STATUS, RECV_DATE, "
-        strSQL += "UOFM, PALLETS, CUBE, CONTPERPLT, QTY_ONHAND, QTY_SHIP, QTY_RECV, QTY_RESERV, QTY_ADJUST, QTY_AVAIL, TMP_ALLOC, "
-        strSQL += "GROSS_WT, TARE_WT, NET_WT, GROSS_EACH, TARE_EACH, NET_EACH, GROSS_EAIN, TARE_EAIN, NET_EAIN, COST_AVG, COST_EACH, "
-        strSQL += "CATCH_WT,  PRODUCTION_CODE, PROD_DATE, PROD_SHIFT, EXPIRATION, EXP_ADJUST, CROSS_DOCK,  Location, BUILDING, AISLE, BAY, RACK, "
-        strSQL += "BATCHCODE, JOB_NUM, LAST_INVOICE, INBOUND_NO, Dispose, HOLD, HOLD_DATE, HOLD_NOTE, RELEASE_DATE, ENTER_BY, ARCHIVE, TOT_COUNT, "
-        strSQL += "CATEGORY, UNIQUECODE, PKEY, TIMESTAMP, LAST_MODBY, LAST_MOD FROM inventry"
+            strSQL = "SELECT OWNER, ITEM_NUM, LOT_NUM, LOT_EXT, VENDORCODE, VENDORITEM, STATUS, RECV_DATE, "
+            strSQL += "UOFM, PALLETS, CUBE, CONTPERPLT, QTY_ONHAND, QTY_SHIP, QTY_RECV, QTY_RESERV, QTY_ADJUST, QTY_AVAIL, TMP_ALLOC, "
+            strSQL += "GROSS_WT, TARE_WT, NET_WT, GROSS_EACH, TARE_EACH, NET_EACH, GROSS_EAIN, TARE_EAIN, NET_EAIN, COST_AVG, COST_EACH, "
+            strSQL += "CATCH_WT,  PRODUCTION_CODE, PROD_DATE, PROD_SHIFT, EXPIRATION, EXP_ADJUST, CROSS_DOCK,  Location, BUILDING, AISLE, BAY, RACK, "
+            strSQL += "BATCHCODE, JOB_NUM, LAST_INVOICE, INBOUND_NO, Dispose, HOLD, HOLD_DATE, HOLD_NOTE, RELEASE_DATE, ENTER_BY, ARCHIVE, TOT_COUNT, "
+            strSQL += "CATEGORY, UNIQUECODE, PKEY, TIMESTAMP, LAST_MODBY, LAST_MOD FROM inventry"
 
-        Olecmd = New OleDb.OleDbCommand(strSQL, dBaseConnection)
+            Olecmd = New OleDb.OleDbCommand(strSQL, dBaseConnection)
 
-        reader = Olecmd.ExecuteReader()
+            reader = Olecmd.ExecuteReader()
 
-        ' Without column mappings, SqlBulkCopy matches columns by position. The SELECT list above
-        ' must therefore stay in the same order as the TSInventory columns.
-        Dim bulk As New SqlBulkCopy(CONN)
-        bulk.DestinationTableName = "dbo.[TSInventory]"
+            ' Without column mappings, SqlBulkCopy matches columns by position. The SELECT list above
+            ' must therefore stay in the same order as the TSInventory columns.
+            Dim bulk As New SqlBulkCopy(CONN)
+            bulk.DestinationTableName = "dbo.[TSInventory]"
 
-        ' 0 turns off the bulk copy timeout, so a large inventry table is not cut off partway.
-        bulk.BulkCopyTimeout = 0
-        AddHandler bulk.SqlRowsCopied, New SqlRowsCopiedEventHandler(AddressOf OnSqlRowsCopied5)
-        ' Updates the TSInventory label after every 50 rows copied.
-        bulk.NotifyAfter = 50
-        bulk.WriteToServer(reader)
-        reader.Close()
+            ' 0 turns off the bulk copy timeout, so a large inventry table is not cut off partway.
+            bulk.BulkCopyTimeout = 0
+            AddHandler bulk.SqlRowsCopied, New SqlRowsCopiedEventHandler(AddressOf OnSqlRowsCopied5)
+            ' Updates the TSInventory label after every 50 rows copied.
+            bulk.NotifyAfter = 50
+            bulk.WriteToServer(reader)
+            reader.Close()
 
-        ' Strips the trailing spaces that fixed-width dBase character fields carry over, on every
-        ' copied column.
-        strSQL = "UPDATE TSInventory SET OWNER=RTRIM(OWNER), ITEM_NUM=RTRIM(ITEM_NUM), LOT_NUM=RTRIM(LOT_NUM), LOT_EXT=RTRIM(LOT_EXT), "
-        strSQL += "VENDORCODE=RTRIM(VENDORCODE), VENDORITEM=RTRIM(VENDORITEM), STATUS=RTRIM(STATUS), RECV_DATE=RTRIM(RECV_DATE), "
-        strSQL += "UOFM=RTRIM(UOFM), PALLETS=RTRIM(PALLETS), CUBE=RTRIM(CUBE), CONTPERPLT=RTRIM(CONTPERPLT), QTY_ONHAND=RTRIM(QTY_ONHAND), "
-        strSQL += "QTY_SHIP=RTRIM(QTY_SHIP), QTY_RECV=RTRIM(QTY_RECV), QTY_RESERV=RTRIM(QTY_RESERV), QTY_ADJUST=RTRIM(QTY_ADJUST), QTY_AVAIL=RTRIM(QTY_AVAIL), "
-        strSQL += "TMP_ALLOC=RTRIM(TMP_ALLOC), GROSS_WT=RTRIM(GROSS_WT), TARE_WT=RTRIM(TARE_WT), NET_WT=RTRIM(NET_WT), GROSS_EACH=RTRIM(GROSS_EACH), "
-        strSQL += "TARE_EACH=RTRIM(TARE_EACH), NET_EACH=RTRIM(NET_EACH), GROSS_EAIN=RTRIM(GROSS_EAIN), TARE_EAIN=RTRIM(TARE_EAIN), NET_EAIN=RTRIM(NET_EAIN), "
-        strSQL += "COST_AVG=RTRIM(COST_AVG), COST_EACH=RTRIM(COST_EACH), CATCH_WT=RTRIM(CATCH_WT),  PRODUCTION_CODE=RTRIM(PRODUCTION_CODE), "
-        strSQL += "PROD_DATE=RTRIM(PROD_DATE), PROD_SHIFT=RTRIM(PROD_SHIFT), EXPIRATION=RTRIM(EXPIRATION),EXP_ADJUST=RTRIM(EXP_ADJUST), "
-        strSQL += "CROSS_DOCK=RTRIM(CROSS_DOCK),  Location=RTRIM(Location), BUILDING=RTRIM(BUILDING), AISLE=RTRIM(AISLE), BAY=RTRIM(BAY), RACK=RTRIM(RACK), "
-        strSQL += "BATCHCODE=RTRIM(BATCHCODE), JOB_NUM=RTRIM(JOB_NUM), LAST_INVOICE=RTRIM(LAST_INVOICE), INBOUND_NO=RTRIM(INBOUND_NO), Dispose=RTRIM(Dispose), HOLD=RTRIM(HOLD), "
-        strSQL += "HOLD_DATE=RTRIM(HOLD_DATE), HOLD_NOTE=RTRIM(HOLD_NOTE), RELEASE_DATE=RTRIM(RELEASE_DATE), ENTER_BY=RTRIM(ENTER_BY), ARCHIVE=RTRIM(ARCHIVE), TOT_COUNT=RTRIM(TOT_COUNT), "
-        strSQL += "CATEGORY=RTRIM(CATEGORY), UNIQUECODE=RTRIM(UNIQUECODE), PKEY=RTRIM(PKEY), TIMESTAMP=RTRIM(TIMESTAMP), LAST_MODBY=RTRIM(LAST_MODBY), LAST_MOD=RTRIM(LAST_MOD)"
-        cmd = New SqlClient.SqlCommand(strSQL, CONN)
-        cmd.ExecuteNonQuery()
+            ' Strips the trailing spaces that fixed-width dBase character fields carry over, on every
+            ' copied column.
+            strSQL = "UPDATE TSInventory SET OWNER=RTRIM(OWNER), ITEM_NUM=RTRIM(ITEM_NUM), LOT_NUM=RTRIM(LOT_NUM), LOT_EXT=RTRIM(LOT_EXT), "
+            strSQL += "VENDORCODE=RTRIM(VENDORCODE), VENDORITEM=RTRIM(VENDORITEM), STATUS=RTRIM(STATUS), RECV_DATE=RTRIM(RECV_DATE), "
+            strSQL += "UOFM=RTRIM(UOFM), PALLETS=RTRIM(PALLETS), CUBE=RTRIM(CUBE), CONTPERPLT=RTRIM(CONTPERPLT), QTY_ONHAND=RTRIM(QTY_ONHAND), "
+            strSQL += "QTY_SHIP=RTRIM(QTY_SHIP), QTY_RECV=RTRIM(QTY_RECV), QTY_RESERV=RTRIM(QTY_RESERV), QTY_ADJUST=RTRIM(QTY_ADJUST), QTY_AVAIL=RTRIM(QTY_AVAIL), "
+            strSQL += "TMP_ALLOC=RTRIM(TMP_ALLOC), GROSS_WT=RTRIM(GROSS_WT), TARE_WT=RTRIM(TARE_WT), NET_WT=RTRIM(NET_WT), GROSS_EACH=RTRIM(GROSS_EACH), "
+            strSQL += "TARE_EACH=RTRIM(TARE_EACH), NET_EACH=RTRIM(NET_EACH), GROSS_EAIN=RTRIM(GROSS_EAIN), TARE_EAIN=RTRIM(TARE_EAIN), NET_EAIN=RTRIM(NET_EAIN), "
+            strSQL += "COST_AVG=RTRIM(COST_AVG), COST_EACH=RTRIM(COST_EACH), CATCH_WT=RTRIM(CATCH_WT),  PRODUCTION_CODE=RTRIM(PRODUCTION_CODE), "
+            strSQL += "PROD_DATE=RTRIM(PROD_DATE), PROD_SHIFT=RTRIM(PROD_SHIFT), EXPIRATION=RTRIM(EXPIRATION),EXP_ADJUST=RTRIM(EXP_ADJUST), "
+            strSQL += "CROSS_DOCK=RTRIM(CROSS_DOCK),  Location=RTRIM(Location), BUILDING=RTRIM(BUILDING), AISLE=RTRIM(AISLE), BAY=RTRIM(BAY), RACK=RTRIM(RACK), "
+            strSQL += "BATCHCODE=RTRIM(BATCHCODE), JOB_NUM=RTRIM(JOB_NUM), LAST_INVOICE=RTRIM(LAST_INVOICE), INBOUND_NO=RTRIM(INBOUND_NO), Dispose=RTRIM(Dispose), HOLD=RTRIM(HOLD), "
+            strSQL += "HOLD_DATE=RTRIM(HOLD_DATE), HOLD_NOTE=RTRIM(HOLD_NOTE), RELEASE_DATE=RTRIM(RELEASE_DATE), ENTER_BY=RTRIM(ENTER_BY), ARCHIVE=RTRIM(ARCHIVE), TOT_COUNT=RTRIM(TOT_COUNT), "
+            strSQL += "CATEGORY=RTRIM(CATEGORY), UNIQUECODE=RTRIM(UNIQUECODE), PKEY=RTRIM(PKEY), TIMESTAMP=RTRIM(TIMESTAMP), LAST_MODBY=RTRIM(LAST_MODBY), LAST_MOD=RTRIM(LAST_MOD)"
+            cmd = New SqlClient.SqlCommand(strSQL, CONN)
+            cmd.ExecuteNonQuery()
 
-        dBaseConnection.Close()
+            dBaseConnection.Close()
+        Catch
+            ' The reader and the dBase connection are released, so the next tick can open it again.
+            If reader IsNot Nothing Then reader.Close()
+            dBaseConnection.Close()
+            Throw
+        End Try
 
         ListBox1.Items.Add(Now() & " TS INVENTORY UPDATED!")
 

@@ -132,6 +132,22 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub Timer2_tries_the_daily_copy_again_after_it_failed()
+        DBase("INSERT INTO inventry (OWNER, LOT_NUM, QTY_AVAIL) VALUES ('ACME', 'L1', 5)")
+        Sql("ALTER TABLE TSInventory RENAME COLUMN LAST_MOD TO LAST_MOD_AWAY")
+        Try
+            Run(Form, "Timer2_Tick", Form, EventArgs.Empty)
+        Finally
+            Sql("ALTER TABLE TSInventory RENAME COLUMN LAST_MOD_AWAY TO LAST_MOD")
+        End Try
+        Assert.StartsWith("POST /errorlog {""appName"":""BrinoRix"",""stackTrace"":""Form1 TIMER2"",", Hooks().Single())
+        Assert.Equal(0, Rows("SELECT Flag FROM TSUpdate_Flag").Count)
+        Run(Form, "Timer2_Tick", Form, EventArgs.Empty)
+        Assert.Equal("True|Inserted", String.Join("|", Rows("SELECT Flag, Last_Trans FROM TSUpdate_Flag")(0).ItemArray))
+        Assert.Equal("ACME", Sql("SELECT OWNER FROM TSInventory"))
+    End Sub
+
+    <Fact>
     Public Sub CLEAR_LOG_empties_the_log()
         Form.ListBox1.Items.Add("line")
         Click(Form.Button7)
