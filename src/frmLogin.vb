@@ -95,7 +95,7 @@ Public Class frmLogin
         cmbUser.DisplayMember = "UserName"
         cmbUser.ValueMember = "ID"
         cmbUser.Text = ""
-        If RunPath = ("C:\Users\DevUser\Desktop\ZENMEZO_Inventory\ZENMEZO_Inventory\bin\Debug") Then
+        If Debugger.IsAttached AndAlso RunPath = ("C:\Users\DevUser\Desktop\ZENMEZO_Inventory\ZENMEZO_Inventory\bin\Debug") Then
 
             Username = "DevUser"
             UGrade = 1
