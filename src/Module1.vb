@@ -43,6 +43,7 @@ Module Module1
             End If
 
         Loop
+        sr.Close()
 
     End Sub
 
@@ -123,8 +124,11 @@ Module Module1
         Command.Parameters.Add("@Status", SqlDbType.NVarChar, 50).Value = Temp_Stat
         ' SmallDateTime keeps whole minutes: 10:15:29 is stored as 10:15, 10:15:30 as 10:16.
         Command.Parameters.Add("@Time", SqlDbType.SmallDateTime).Value = Now
-        Command.ExecuteNonQuery()
-        DBClose()
+        Try
+            Command.ExecuteNonQuery()
+        Finally
+            DBClose()
+        End Try
 
     End Sub
     Function FileExists(ByVal FileFullPath As String) As Boolean
@@ -149,6 +153,7 @@ Module Module1
                 fileInfo = strBuff & vbNewLine
 
             Loop
+            sr.Close()
             Return fileInfo
         Else
             ' Fallback when the settings file is absent.

@@ -132,26 +132,29 @@ Public Class frmLogin
                 cmd = New SqlCommand(SQL, CONN)
                 cmd.Parameters.AddWithValue("@Username", Me.cmbUser.Text)
                 Dim reader As SqlDataReader = cmd.ExecuteReader()
-                Do While reader.Read()
-                    If Me.txtPass.Text = reader.Item("Password") Then
-                        Username = Me.cmbUser.Text
-                        UGrade = reader.Item("Grade")
-                        User_ID = reader.Item("ID")
-                        Me.lblLOG.Text = "Hello !! " & Username & " hit enter to continue"
-                    Else
-                        Dim pos As Point = Me.Location
-                        Dim myX As Double = pos.X
-                        Dim myY As Double = pos.Y
-                        Dim d As Double
-                        For d = 10 To 0 Step -0.07
-                            Me.Location = New Point(myX - d, CInt(myY))
-                            Me.Location = New Point(myX + d, CInt(myY))
-                        Next
-                        MsgBox("The username or password you entered is incorrect")
-                    End If
-                Loop
-                reader.Close()
-                DBClose()
+                Try
+                    Do While reader.Read()
+                        If Me.txtPass.Text = reader.Item("Password") Then
+                            Username = Me.cmbUser.Text
+                            UGrade = reader.Item("Grade")
+                            User_ID = reader.Item("ID")
+                            Me.lblLOG.Text = "Hello !! " & Username & " hit enter to continue"
+                        Else
+                            Dim pos As Point = Me.Location
+                            Dim myX As Double = pos.X
+                            Dim myY As Double = pos.Y
+                            Dim d As Double
+                            For d = 10 To 0 Step -0.07
+                                Me.Location = New Point(myX - d, CInt(myY))
+                                Me.Location = New Point(myX + d, CInt(myY))
+                            Next
+                            MsgBox("The username or password you entered is incorrect")
+                        End If
+                    Loop
+                Finally
+                    reader.Close()
+                    DBClose()
+                End Try
             Else
                 If Username = Me.cmbUser.Text Then
                     User_Log("IN v" & String.Format("{0}.{1:00}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor))
