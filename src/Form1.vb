@@ -17,7 +17,7 @@ Public Class Form1
     Dim cmd As SqlCommand
     Dim ds As New DataSet
     Dim strSQL As String
-    Dim Olecmd As oleDBCommand
+    Dim Olecmd As OleDbCommand
     Dim i, iResult, iResult2 As Integer
 
     Private TimerCounter As Integer = 0
@@ -574,7 +574,7 @@ Public Class Form1
 
                 cmd = New SqlClient.SqlCommand("SELECT Pronumber FROM IN_Container WHERE Loc_Check = 0", CONN)
                 Pronumber = cmd.ExecuteScalar
-                Dim cmd2 As New oleDB.oleDBCommand("SELECT Location FROM inventry WHERE Inbound_No = '" & Pronumber & "' ",
+                Dim cmd2 As New OleDb.OleDbCommand("SELECT Location FROM inventry WHERE Inbound_No = '" & Pronumber & "' ",
                                                    dBaseConnection)
 
                 CntrLoc = Convert.ToString(cmd2.ExecuteScalar)
@@ -605,7 +605,7 @@ Public Class Form1
 
                 cmd = New SqlClient.SqlCommand("SELECT Pronumber FROM IN_Container WHERE Pallets = 0", CONN)
                 Pronumber = cmd.ExecuteScalar
-                Dim cmd4 As New oleDB.oleDBCommand("SELECT Pallets FROM inbound WHERE Pronumber = '" & Pronumber & "' ",
+                Dim cmd4 As New OleDb.OleDbCommand("SELECT Pallets FROM inbound WHERE Pronumber = '" & Pronumber & "' ",
                                                    dBaseConnection)
 
                 ' A zero pallet count is stored as 9999 for now. Otherwise the row would still
