@@ -149,12 +149,12 @@ Public Class Form1
                 If DataGrid1.Rows(i).Cells(13).Value = True Then
 
                     Dim dBaseCmd As OleDbCommand
-                    Dim Loc, Lot_num, Lot_ext, LocAisle, LocBay, CntrLoc As String
-                    Dim CntrLoc2 As String
+                    Dim Loc, Lot_num, Lot_ext, LocAisle, LocBay, Qty As String
+                    Dim OldLoc As String
 
                     Lot_num = DataGrid1.Rows(i).Cells(1).Value
-                    CntrLoc = DataGrid1.Rows(i).Cells(5).Value
-                    CntrLoc2 = DataGrid1.Rows(i).Cells(10).Value
+                    Qty = DataGrid1.Rows(i).Cells(5).Value
+                    OldLoc = DataGrid1.Rows(i).Cells(10).Value
 
                     ' A stored Diff_Ext takes priority. Otherwise a Lot_Ext of 0 means an empty
                     ' extension, and any other value is used as it is.
@@ -194,7 +194,7 @@ Public Class Form1
                     ' Spaces are removed before the result is compared with Old_Location from the
                     ' scanner table.
                     Loc = Loc.Replace(" ", Nothing)
-                    If Loc = CntrLoc2 Then
+                    If Loc = OldLoc Then
 
                         strSQL = "UPDATE inbndlst SET location= ?, "
                         strSQL += " building= ?, "
@@ -262,12 +262,12 @@ Public Class Form1
                 If DataGrid1.Rows(i).Cells(13).Value = True Then
 
                     Dim dBaseCmd As OleDbCommand
-                    Dim Loc2, Lot_num2, Lot_ext, LocAisle, LocBay, CntrLoc2 As String
-                    Dim CntrLoc3, Lot_ext3 As String
+                    Dim Loc2, Lot_num2, Lot_ext, LocAisle, LocBay, Qty As String
+                    Dim OldLoc, Lot_ext3 As String
 
                     Lot_num2 = DataGrid1.Rows(i).Cells(1).Value
-                    CntrLoc2 = DataGrid1.Rows(i).Cells(5).Value
-                    CntrLoc3 = DataGrid1.Rows(i).Cells(10).Value
+                    Qty = DataGrid1.Rows(i).Cells(5).Value
+                    OldLoc = DataGrid1.Rows(i).Cells(10).Value
 
                     If DataGrid1.Rows(i).Cells(15).Value <> "" Then
                         Lot_ext3 = DataGrid1.Rows(i).Cells(15).Value
@@ -301,7 +301,7 @@ Public Class Form1
 
                     Loc2 = Loc2.Replace(" ", Nothing)
 
-                    If Loc2 = CntrLoc3 Then
+                    If Loc2 = OldLoc Then
 
                         strSQL = "UPDATE inbndlst SET location= ?, "
                         strSQL += " building= ?, "
@@ -349,7 +349,7 @@ Public Class Form1
                         strSQL = strSQL & " AND Aisle = ? AND BAY = ?"
                         ' The aisle is the first 2 characters of Old_Location and the bay the next
                         ' 3. For example, "D0112" gives aisle "D0" and bay "112".
-                        dBaseCmd = NewDbaseCommand(strSQL, Lot_num2, DataGrid1.Rows(i).Cells(5).Value, Mid(CntrLoc3, 1, 2), Mid(CntrLoc3, 3, 3))
+                        dBaseCmd = NewDbaseCommand(strSQL, Lot_num2, DataGrid1.Rows(i).Cells(5).Value, Mid(OldLoc, 1, 2), Mid(OldLoc, 3, 3))
 
                         If Not dBaseCmd.ExecuteScalar Is Nothing Then
 
