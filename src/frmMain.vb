@@ -293,8 +293,8 @@ Public Class frmMain
         Dim OLoc1 As String = ""
         Dim OLoc2 As String = ""
         Dim OLoc As String = ""
-        Dim NLoc As String = ""
-        Dim aOLch1 As String = ""
+        Dim OldLoc As String = ""
+        Dim PrevLocation As String = ""
 
         iResult = 0
 
@@ -336,36 +336,35 @@ Public Class frmMain
                     cmd = New SqlCommand(strSQL, CONN)
                     cmd.Parameters.AddWithValue("@Barcode", DataGrid1.Rows(i).Cells(14).Value)
                     cmd.Parameters.AddWithValue("@LocID", DataGrid1.Rows(i).Cells(0).Value)
-                    aOLch1 = DataGrid1.Rows(i).Cells(10).Value.ToString
+                    PrevLocation = DataGrid1.Rows(i).Cells(10).Value.ToString
                     Dim strReader As SqlDataReader = cmd.ExecuteReader
                     If strReader.Read Then
-                        aOLch1 = strReader.Item("New_Location")
+                        PrevLocation = strReader.Item("New_Location")
                     End If
                     strReader.Close()
 
                     ' A centre location is not written to Old_Location, but it is still copied
                     ' into cell 10 below.
-                    If aOLch1.Contains("CENTRE") = False Then
+                    If PrevLocation.Contains("CENTRE") = False Then
                         Try
                             ' For a Calgary pallet whose sixth character is a letter, the last
                             ' character becomes its alphabet position (A=1, B=2…), matching the
                             ' bay rewrite in Location_Table: 'AB012C' → 'AB0123'. Any conversion
                             ' error is ignored and the value is kept as read.
-                            If DataGrid1.Rows(i).Cells(7).Value = "CALGARY CENTRE" And Not IsNumeric(Mid(aOLch1, 6, 1)) Then
-                                Dim TestChar As Integer = Asc(Char.ToUpper(CChar(Mid(aOLch1, 6, 1)))) - 64
-                                Dim aOLch2 As String = TestChar.ToString
-                                aOLch1 = aOLch1.Substring(0, aOLch1.Length - 1) & aOLch2
+                            If DataGrid1.Rows(i).Cells(7).Value = "CALGARY CENTRE" And Not IsNumeric(Mid(PrevLocation, 6, 1)) Then
+                                Dim LetterPosition As Integer = Asc(Char.ToUpper(CChar(Mid(PrevLocation, 6, 1)))) - 64
+                                PrevLocation = PrevLocation.Substring(0, PrevLocation.Length - 1) & LetterPosition.ToString
                             End If
                         Catch ex As Exception
                         End Try
 
                         cmd3 = New SqlCommand("UPDATE LOCATION SET Old_Location = @OldLocation WHERE Loc_ID = @LocID ", CONN)
-                        cmd3.Parameters.AddWithValue("@OldLocation", aOLch1)
+                        cmd3.Parameters.AddWithValue("@OldLocation", PrevLocation)
                         cmd3.Parameters.AddWithValue("@LocID", DataGrid1.Rows(i).Cells(0).Value)
                         cmd3.ExecuteNonQuery()
                     End If
 
-                    DataGrid1.Rows(i).Cells(10).Value = aOLch1
+                    DataGrid1.Rows(i).Cells(10).Value = PrevLocation
                 End If
 
                 ' Clearing Input_Check means the old-location lookup runs only once per Location
@@ -486,7 +485,7 @@ Public Class frmMain
                 strLot = DataGrid1.Rows(i).Cells(1).Value
                 strExt = DataGrid1.Rows(i).Cells(2).Value
                 qty = DataGrid1.Rows(i).Cells(5).Value
-                NLoc = DataGrid1.Rows(i).Cells(10).Value
+                OldLoc = DataGrid1.Rows(i).Cells(10).Value
 
                 ' This reads Inventory's current Aisle and Bay for this lot, extension and
                 ' quantity. "ZZ" is used when nothing matches or Aisle is NULL, so OLoc cannot equal
@@ -519,10 +518,10 @@ Public Class frmMain
                 OLoc = (OLoc1 & OLoc2).Replace(" ", Nothing)
 
                 ' The move is applied only when inventory still sits at the scanned old location;
-                ' NLoc holds Old_Location from cell 10. For example, Aisle 'D12' and Bay '045'
+                ' OldLoc holds Old_Location from cell 10. For example, Aisle 'D12' and Bay '045'
                 ' give 'D12045', which must equal Old_Location 'D12045'. The row is closed only
                 ' when exactly one Inventory row has this lot and extension.
-                If OLoc = NLoc Then
+                If OLoc = OldLoc Then
                     strSQL = "UPDATE Inventory SET "
                     strSQL = strSQL + " Aisle = @Aisle, "
                     strSQL = strSQL + " Bay = @Bay "
@@ -580,7 +579,7 @@ SkipToNextRecord:
                 strLot = DataGrid1.Rows(i).Cells(1).Value
                 strExt = DataGrid1.Rows(i).Cells(2).Value
                 qty = DataGrid1.Rows(i).Cells(5).Value
-                NLoc = DataGrid1.Rows(i).Cells(10).Value
+                OldLoc = DataGrid1.Rows(i).Cells(10).Value
                 strSQL = "SELECT Aisle FROM Inventory "
                 strSQL = strSQL + " WHERE Lot_No = @LotNo AND Diff_ext = @DiffExt AND Qty = @Qty AND (Current_Qty > 0 OR Reserve_Qty > 0)  "
 
@@ -604,7 +603,7 @@ SkipToNextRecord:
                 OLoc2 = Convert.ToString(cmd.ExecuteScalar)
                 If Mid(OLoc2, 1, 1) = " " Then OLoc2 = ""
                 OLoc = (OLoc1 & OLoc2).Replace(" ", Nothing)
-                If OLoc = NLoc Then
+                If OLoc = OldLoc Then
                     strSQL = "UPDATE Inventory SET "
                     strSQL = strSQL + " Aisle = @Aisle, "
                     strSQL = strSQL + " Bay = @Bay "
@@ -651,7 +650,7 @@ SkipToNextRecord:
 
                 strLot = DataGrid1.Rows(i).Cells(1).Value
                 qty = DataGrid1.Rows(i).Cells(5).Value
-                NLoc = DataGrid1.Rows(i).Cells(10).Value
+                OldLoc = DataGrid1.Rows(i).Cells(10).Value
 
                 ' The extension comes from Diff_Ext when it is set, else from Lot_Ext, with a
                 ' Lot_Ext of 0 sent as "00".
@@ -694,7 +693,7 @@ SkipToNextRecord:
                 End If
 
                 OLoc = (OLoc1 & OLoc2).Replace(" ", Nothing)
-                If OLoc = NLoc Then
+                If OLoc = OldLoc Then
                     strSQL = "UPDATE Inventory SET "
                     strSQL = strSQL + " Aisle = @Aisle, "
                     strSQL = strSQL + " Bay = @Bay "
@@ -722,23 +721,23 @@ SkipToNextRecord:
                     ' location matches rows with no Aisle and Bay.
                     strSQL = "SELECT MAX(Lot_ext) FROM Inventory "
                     strSQL = strSQL + " WHERE Lot_No = @LotNo AND Qty = @Qty AND (Current_Qty > 0 OR Reserve_Qty > 0) "
-                    If NLoc = "" Then
+                    If OldLoc = "" Then
                         strSQL = strSQL + " AND (Aisle = '' OR Aisle Is Null) AND (BAY = '' OR BAY Is Null) "
                     Else
                         ' Old_Location is split by centre: ROY is 3 aisle + 4 bay characters,
                         ' FRASERWOOD is 2 + 3, and CALGARY is 2 + 4. Calgary 'AB0123' gives Aisle
                         ' 'AB' and Bay '0123'. Any other centre filters on Aisle 'VVVV' instead.
                         If DataGrid1.Rows(i).Cells(7).Value.ToString.Contains("ROY") Then
-                            findAisle = Mid(NLoc, 1, 3)
-                            findBay = Mid(NLoc, 4, 4)
+                            findAisle = Mid(OldLoc, 1, 3)
+                            findBay = Mid(OldLoc, 4, 4)
                             strSQL = strSQL + " AND Aisle = @Aisle AND BAY = @Bay"
                         ElseIf DataGrid1.Rows(i).Cells(7).Value.ToString.Contains("FRASERWOOD") Then
-                            findAisle = Mid(NLoc, 1, 2)
-                            findBay = Mid(NLoc, 3, 3)
+                            findAisle = Mid(OldLoc, 1, 2)
+                            findBay = Mid(OldLoc, 3, 3)
                             strSQL = strSQL + " AND Aisle = @Aisle AND BAY = @Bay"
                         ElseIf DataGrid1.Rows(i).Cells(7).Value.ToString.Contains("CALGARY") Then
-                            findAisle = Mid(NLoc, 1, 2)
-                            findBay = Mid(NLoc, 3, 4)
+                            findAisle = Mid(OldLoc, 1, 2)
+                            findBay = Mid(OldLoc, 3, 4)
                             strSQL = strSQL + " AND Aisle = @Aisle AND BAY = @Bay"
                         Else
                             strSQL = strSQL + " AND Aisle = 'VVVV'"
