@@ -120,7 +120,7 @@ Module Module1
         Command.Parameters.Add("@UID", SqlDbType.Int).Value = User_ID
         Command.Parameters.Add("@UName", SqlDbType.NVarChar, 50).Value = Username
         ' Stores the machine name here, not the Station field.
-        Command.Parameters.Add("@Station", SqlDbType.NVarChar, 50).Value = Environment.MachineName.ToString()
+        Command.Parameters.Add("@Station", SqlDbType.NVarChar, 50).Value = Environment.MachineName
         Command.Parameters.Add("@Status", SqlDbType.NVarChar, 50).Value = Temp_Stat
         ' SmallDateTime keeps whole minutes: 10:15:29 is stored as 10:15, 10:15:30 as 10:16.
         Command.Parameters.Add("@Time", SqlDbType.SmallDateTime).Value = Now
@@ -163,9 +163,7 @@ Module Module1
 
     Public Function RemoveWhitespace(fullString As String) As String
         ' Drops every Unicode whitespace character, inner ones too: "A 1\t2" becomes "A12".
-        Dim whitespaceless = New String(fullString.Where(Function(x) Not Char.IsWhiteSpace(x)).ToArray())
-
-        Return whitespaceless
+        Return New String(fullString.Where(Function(x) Not Char.IsWhiteSpace(x)).ToArray())
     End Function
     Public Sub Location_Log(Loc_ID As Integer, Lot_NO As String, Action As String, Location As String)
         DBopen()

@@ -33,8 +33,7 @@ Public Class frmLogin
         End If
     End Function
     Function GetComputerName() As String
-        Dim strPCName As String = System.Net.Dns.GetHostName()
-        Return strPCName
+        Return System.Net.Dns.GetHostName()
     End Function
     Private Sub BGW1_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BGW1.ProgressChanged
         Me.PBar.Value = e.ProgressPercentage
@@ -64,7 +63,7 @@ Public Class frmLogin
         Dim oProperties As IPInterfaceProperties = Nothing
         Dim oAdresses As GatewayIPAddressInformationCollection = Nothing
 
-        Dim ApplicationStartupPath As String = Application.ExecutablePath.ToString()
+        Dim ApplicationStartupPath As String = Application.ExecutablePath
         Dim dirs() As String = ApplicationStartupPath.Split("\"c)
         For iDir As Integer = 0 To dirs.Length - 2 ' Loop through all directories.
             If Not RunPath = ("") Then RunPath &= "\"

@@ -805,8 +805,7 @@ SkipToNextRecord:
 
 
     Public Function GetComputerName() As String
-        Dim strComputerName As String = System.Net.Dns.GetHostName()
-        Return strComputerName
+        Return System.Net.Dns.GetHostName()
     End Function
 
     ''' <summary>
