@@ -57,7 +57,7 @@ Public Class frmLogin
     End Sub
     Private RunPath As String
     Private Sub frmLogin_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim iStr As String = ""
+        Dim ipAddress As String = ""
         RunPath = ""
         Dim aInterfaces() As NetworkInterface
         Dim oProperties As IPInterfaceProperties = Nothing
@@ -74,12 +74,12 @@ Public Class frmLogin
         For Each iNetwork As NetworkInterface In aInterfaces
             oProperties = iNetwork.GetIPProperties()
             oAdresses = oProperties.GatewayAddresses
-            For Each delegateaddress As GatewayIPAddressInformation In oAdresses
-                If Not delegateaddress.Address.ToString = "::" Then iStr = delegateaddress.Address.ToString
+            For Each oGateway As GatewayIPAddressInformation In oAdresses
+                If Not oGateway.Address.ToString = "::" Then ipAddress = oGateway.Address.ToString
             Next
         Next
 
-        If Mid(iStr, 1, 2) = "19" Then
+        If Mid(ipAddress, 1, 2) = "19" Then
             My.Settings.RunTimeConnectionString = My.Settings.HC_GatewayConnectionString
             CONN = New SqlConnection(My.Settings.HC_STORAGEConnectionString)
         End If
